@@ -14,7 +14,7 @@ Public Class frmMain
     Dim cRed As UInteger = RGB(255, 0, 0)
     Dim cBlue As UInteger = RGB(0, 0, 255)
     Dim cGreen As UInteger = RGB(0, 255, 0)
-    Dim BasePath As String = "C:\dev\HydroLidar"
+    Dim BasePath As String = My.Settings.BasePath
     Dim _tree As New MapWindow.Analysis.Topology.KDTree.KDTree(2) 'By definition a 2-D point for a Kd Tree
 
     Private Sub btnLoadDEM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoadDEM.Click
