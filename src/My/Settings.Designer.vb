@@ -44,16 +44,13 @@ Namespace My
             End Get
         End Property
         
-        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("C:\dev\HydroLidar")>  _
-        Public Property BasePath() As String
+        Public ReadOnly Property BasePath() As String
             Get
                 Return CType(Me("BasePath"),String)
             End Get
-            Set
-                Me("BasePath") = value
-            End Set
         End Property
     End Class
 End Namespace
