@@ -7,7 +7,7 @@ Imports NetTopologySuite.Geometries
 Namespace AxMapWinGIS
 
     Public Class _DMapEvents_MouseDownEvent
-        Public button, shift, x, y As Integer
+        Public x, y As Integer
     End Class
 
     Public Class AxMap
@@ -135,7 +135,7 @@ Namespace AxMapWinGIS
 
         Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
             MyBase.OnMouseDown(e)
-            RaiseEvent MouseDownEvent(Me, New _DMapEvents_MouseDownEvent With {.button = e.Button, .x = e.X, .y = e.Y})
+            RaiseEvent MouseDownEvent(Me, New _DMapEvents_MouseDownEvent With {.x = e.X, .y = e.Y})
         End Sub
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)

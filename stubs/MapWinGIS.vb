@@ -26,7 +26,7 @@ Namespace MapWinGIS
         Public ReadOnly Header As New GridHeader
         Private Values As Single(,)
 
-        Public Function Open(ByVal FileName As String) As Boolean
+        Public Sub Open(ByVal FileName As String)
             Using BR As New BinaryReader(File.OpenRead(FileName))
                 Header.NumberCols = BR.ReadInt32()
                 Header.NumberRows = BR.ReadInt32()
@@ -41,8 +41,7 @@ Namespace MapWinGIS
                     Next
                 Next
             End Using
-            Return True
-        End Function
+        End Sub
 
         Public ReadOnly Property Value(ByVal Column As Integer, ByVal Row As Integer) As Double
             Get
@@ -129,10 +128,9 @@ Namespace MapWinGIS
     Public Class Shapefile
         Public Shapes As New List(Of Shape)
 
-        Public Function Open(ByVal FileName As String) As Boolean
+        Public Sub Open(ByVal FileName As String)
             Shapes = NetTopologySuite.IO.Esri.Shapefile.ReadAllGeometries(FileName).Select(Function(G) New Shape With {.Geometry = G}).ToList()
-            Return True
-        End Function
+        End Sub
 
         Public ReadOnly Property NumShapes As Integer
             Get
