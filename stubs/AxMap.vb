@@ -35,6 +35,8 @@ Namespace AxMapWinGIS
         Public OcxState As AxHost.State
         Public Event MouseDownEvent(ByVal sender As Object, ByVal e As _DMapEvents_MouseDownEvent)
         Private DrawingLayers As Integer
+        ''' <summary>The extent of all layers added; null while there are none.</summary>
+        Private ReadOnly FullExtent As New Envelope()
 
         Public Sub New()
             DoubleBuffered = True
@@ -49,6 +51,8 @@ Namespace AxMapWinGIS
 
         Public Function AddLayer(ByVal Data As Object, ByVal Visible As Boolean) As Integer
             Layers.Add(New Layer With {.Data = Data, .Visible = Visible})
+            FullExtent.ExpandToInclude(If(TypeOf Data Is MapWinGIS.Image, CType(Data, MapWinGIS.Image).Extent,
+                New GeometryCollection(CType(Data, MapWinGIS.Shapefile).Shapes.Select(Function(S) S.Geometry).ToArray()).EnvelopeInternal))
             Invalidate()
             Return Layers.Count - 1
         End Function
@@ -106,21 +110,9 @@ Namespace AxMapWinGIS
             Draw(New Drawing With {.Kind = "Line", .X1 = x1, .Y1 = y1, .X2 = x2, .Y2 = y2, .Size = Width, .Color = Color})
         End Sub
 
-        ''' <summary>The extent of all layers added, or Nothing while there are none.</summary>
-        Private Function Extent() As Envelope
-            Dim Result As Envelope = Nothing
-            For Each L In Layers
-                Dim E As Envelope = If(TypeOf L.Data Is MapWinGIS.Image, CType(L.Data, MapWinGIS.Image).Extent,
-                    New GeometryCollection(CType(L.Data, MapWinGIS.Shapefile).Shapes.Select(Function(S) S.Geometry).ToArray()).EnvelopeInternal)
-                If Result Is Nothing Then Result = New Envelope(E) Else Result.ExpandToInclude(E)
-            Next
-            Return Result
-        End Function
-
         ''' <summary>Map units per pixel and the map point at the control's top left, fitting the extent to the control.</summary>
         Private Sub GetTransform(ByRef Scale As Double, ByRef Left As Double, ByRef Top As Double)
-            Dim E = Extent()
-            If E Is Nothing OrElse E.IsNull Then E = New Envelope(0, 1, 0, 1)
+            Dim E = If(FullExtent.IsNull, New Envelope(0, 1, 0, 1), FullExtent)
             Scale = Math.Max(Math.Max(E.Width / Math.Max(ClientSize.Width, 1), E.Height / Math.Max(ClientSize.Height, 1)), 0.000001)
             Left = E.Centre.X - ClientSize.Width * Scale / 2
             Top = E.Centre.Y + ClientSize.Height * Scale / 2
