@@ -60,6 +60,7 @@ Public Class frmMain
         AxMap1.NewDrawing(MapWinGIS.tkDrawReferenceList.dlSpatiallyReferencedList)
 
         ReDim Nodes(nNodes - 1)
+        _tree = New MapWindow.Analysis.Topology.KDTree.KDTree(2)
 
         Dim i As Integer
         For i = 0 To nNodes - 1
@@ -71,10 +72,10 @@ Public Class frmMain
                 Nodes(i).X = Outlets.Shape(i).Point(0).x
                 Nodes(i).Y = Outlets.Shape(i).Point(0).y
             Else
-                ' The range spans the whole grid. Example: XllCenter 1000, 200 columns, dX 10
-                ' gives X from 1000 up to, but not including, 3000.
-                Nodes(i).X = RandBetween(g.Header.XllCenter, g.Header.XllCenter + g.Header.NumberCols * g.Header.dX)
-                Nodes(i).Y = RandBetween(g.Header.YllCenter, g.Header.YllCenter + g.Header.NumberRows * g.Header.dY)
+                ' The range spans the whole grid, from the outer edge of the lower left cell. Example: XllCenter
+                ' 1000, 200 columns, dX 10 gives X from 995 up to, but not including, 2995.
+                Nodes(i).X = RandBetween(g.Header.XllCenter - g.Header.dX / 2, g.Header.XllCenter + (g.Header.NumberCols - 0.5) * g.Header.dX)
+                Nodes(i).Y = RandBetween(g.Header.YllCenter - g.Header.dY / 2, g.Header.YllCenter + (g.Header.NumberRows - 0.5) * g.Header.dY)
             End If
 
             Dim kdPoint = New Double() {Nodes(i).X, Nodes(i).Y}
@@ -225,6 +226,7 @@ Public Class frmMain
         Me.nNodes = LH.Count
 
         ReDim Nodes(nNodes - 1)
+        _tree = New MapWindow.Analysis.Topology.KDTree.KDTree(2)
 
         Dim i As Integer
         For i = 0 To LH.Count - 1

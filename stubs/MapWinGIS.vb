@@ -20,7 +20,8 @@ Namespace MapWinGIS
 
     ''' <summary>
     ''' A grid read from the stand-in's binary layout: Int32 NumberCols, Int32 NumberRows, Double dX,
-    ''' dY, XllCenter, YllCenter, then the Single values row by row from the northern row, west to east.
+    ''' dY, XllCenter, YllCenter (the centre of the lower left cell), then the Single values row by row
+    ''' from the northern row, west to east.
     ''' </summary>
     Public Class Grid
         Public ReadOnly Header As New GridHeader
@@ -62,8 +63,8 @@ Namespace MapWinGIS
         End Property
 
         Public Sub ProjToCell(ByVal x As Double, ByVal y As Double, ByRef Column As Integer, ByRef Row As Integer)
-            Column = CInt(Math.Floor((x - Header.XllCenter) / Header.dX))
-            Row = Header.NumberRows - 1 - CInt(Math.Floor((y - Header.YllCenter) / Header.dY))
+            Column = CInt(Math.Floor((x - Header.XllCenter) / Header.dX + 0.5))
+            Row = Header.NumberRows - 1 - CInt(Math.Floor((y - Header.YllCenter) / Header.dY + 0.5))
         End Sub
     End Class
 
@@ -99,7 +100,7 @@ Namespace MapWinGIS
         Public Function GridToImage(ByVal Grid As Grid, ByVal ColorScheme As GridColorScheme) As Image
             Dim H = Grid.Header
             Dim Result As New Image With {.Picture = New System.Drawing.Bitmap(H.NumberCols, H.NumberRows),
-                .Extent = New Envelope(H.XllCenter, H.XllCenter + H.NumberCols * H.dX, H.YllCenter, H.YllCenter + H.NumberRows * H.dY)}
+                .Extent = New Envelope(H.XllCenter - H.dX / 2, H.XllCenter + (H.NumberCols - 0.5) * H.dX, H.YllCenter - H.dY / 2, H.YllCenter + (H.NumberRows - 0.5) * H.dY)}
             For Row As Integer = 0 To H.NumberRows - 1
                 For Column As Integer = 0 To H.NumberCols - 1
                     Result.Picture.SetPixel(Column, Row, ColorScheme.GetColor(Grid.Value(Column, Row)))

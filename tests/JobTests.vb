@@ -8,7 +8,7 @@ Imports Xunit
 
 ''' <summary>
 ''' The jobs of frmMain, each run as the program runs it, on small input files written under a
-''' temporary BasePath: a 100 x 50 grid of 2 m cells whose lower left corner is (100, 200) and
+''' temporary BasePath: a 100 x 50 grid of 2 m cells whose lower left cell is centred on (100, 200) and
 ''' whose value rises 2 a column eastwards and 3 a row northwards, five outlets and a basin.
 ''' </summary>
 Public Class JobTests
@@ -46,6 +46,10 @@ Public Class JobTests
         Return Form.AxMap1.Drawings.Where(Function(D) D.Kind = Kind).ToList()
     End Function
 
+    Private Sub ClickMap(ByVal X As Integer, ByVal Y As Integer)
+        GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form.AxMap1, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
+    End Sub
+
     Private Sub CreatePoints()
         Form.btnLoadDEM.PerformClick()
         Form.btnLoadOutlets.PerformClick()
@@ -57,7 +61,7 @@ Public Class JobTests
         Form.btnLoadDEM.PerformClick()
         Dim Img = CType(Form.AxMap1.Layers.Single().Data, MapWinGIS.Image)
         Assert.Equal(New Drawing.Size(100, 50), Img.Picture.Size)
-        Assert.Equal(New Envelope(100, 300, 200, 300), Img.Extent)
+        Assert.Equal(New Envelope(99, 299, 199, 299), Img.Extent)
         ' The highest cell lies in the north-east, the top of the ramp; the lowest in the south-west.
         Assert.Equal(Drawing.Color.White.ToArgb(), Img.Picture.GetPixel(99, 0).ToArgb())
         Assert.Equal(Drawing.Color.FromArgb(40, 130, 40).ToArgb(), Img.Picture.GetPixel(0, 49).ToArgb())
@@ -82,7 +86,8 @@ Public Class JobTests
         Assert.Equal(5005, Drawn("Point").Count)
         Assert.Equal({105.0, 205.0}, {All(0).X, All(0).Y})
         For Each N In All
-            Assert.Equal(Math.Floor((N.X - 100) / 2) * 2 + Math.Floor((N.Y - 200) / 2) * 3, N.Z)
+            Assert.True(N.X >= 99 AndAlso N.X < 299 AndAlso N.Y >= 199 AndAlso N.Y < 299)
+            Assert.Equal(Math.Floor((N.X - 99) / 2) * 2 + Math.Floor((N.Y - 199) / 2) * 3, N.Z)
         Next
     End Sub
 
@@ -120,14 +125,15 @@ Public Class JobTests
         CreatePoints()
         Dim X, Y As Double
         Form.AxMap1.PixelToProj(300, 200, X, Y)
-        GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form.AxMap1, {New MouseEventArgs(MouseButtons.Left, 1, 300, 200, 0)})
+        ClickMap(300, 200)
         Dim Expected = Nodes().OrderBy(Function(N) (N.X - X) ^ 2 + (N.Y - Y) ^ 2).Take(10).Select(Function(N) (N.X, N.Y))
         Assert.Equal(Expected, Drawn("Circle").Where(Function(C) C.Fill).Select(Function(C) (C.X1, C.Y1)))
     End Sub
 
     ''' <summary>
     ''' A LAS 1.2 file of three format 1 records (28 bytes each), the first two at the same X and Y,
-    ''' with 40 bytes of variable length records between its header and its points.
+    ''' with 40 bytes of variable length records between its header and its points, read after
+    ''' synthetic points were made: a map click then finds the LAS nodes alone.
     ''' </summary>
     <Fact>
     Public Sub ReadLAS_MakesANodeOfEachRecordAndWritesTheShapefile()
@@ -144,12 +150,15 @@ Public Class JobTests
                 BW.Write(P.Item1) : BW.Write(P.Item2) : BW.Write(P.Item3) : BW.Write(New Byte(15) {})
             Next
         End Using
+        CreatePoints()
         Form.ReadLAS.PerformClick()
         Dim Expected = {(1000.01, 2000.02, 11.5), (1000.01, 2000.02, 6.5), (1500.0, 1999.96, 70.0)}
         Assert.Equal(Expected, Nodes().Select(Function(N) (Math.Round(N.X, 6), Math.Round(N.Y, 6), N.Z)))
         Dim Saved = NetTopologySuite.IO.Esri.Shapefile.ReadAllGeometries(Path.Combine(DataPath, "TestLidar.shp")).Cast(Of Point)()
         Assert.Equal(Expected, Saved.Select(Function(P) (Math.Round(P.X, 6), Math.Round(P.Y, 6), P.Z)))
-        Assert.Equal(3, CType(Form.AxMap1.Layers.Single().Data, MapWinGIS.Shapefile).NumShapes)
+        Assert.Equal(3, CType(Form.AxMap1.Layers.Last().Data, MapWinGIS.Shapefile).NumShapes)
+        ClickMap(300, 200)
+        Assert.Equal(Nodes().Select(Function(N) (N.X, N.Y)).OrderBy(Function(P) P), Drawn("Circle").Select(Function(C) (C.X1, C.Y1)).OrderBy(Function(P) P))
     End Sub
 
     <Fact>
