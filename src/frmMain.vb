@@ -6,6 +6,7 @@ Imports LidarReader
 ''' </summary>
 Public Class frmMain
     Dim nNodes As Integer = 5000
+    Dim nRandomNodes As Integer = 5000
     Dim NoiseFactor As Integer = 0
     Dim K As Integer = 20
     Dim g As New MapWinGIS.Grid
@@ -55,7 +56,7 @@ Public Class frmMain
         Dim gMin As Double = g.Minimum
 
         'Add the number of outlet points to the total number of random points
-        nNodes = nNodes + Outlets.NumShapes
+        nNodes = nRandomNodes + Outlets.NumShapes
 
         AxMap1.NewDrawing(MapWinGIS.tkDrawReferenceList.dlSpatiallyReferencedList)
 
@@ -110,6 +111,7 @@ Public Class frmMain
     ''' </summary>
     Private Sub btnTry_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTry.Click
         Dim n As Integer
+        If Nodes Is Nothing Then Exit Sub
         For n = 0 To 4
 
             ProcessNode(Nodes(n))
@@ -176,6 +178,7 @@ Public Class frmMain
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim i As Integer
+        If Nodes Is Nothing Then Exit Sub
         For i = 0 To nNodes - 1
             ' Nodes with no higher neighbour linking down to them keep DownNode as Nothing and get
             ' no line.
@@ -255,6 +258,7 @@ Public Class frmMain
             _tree.Insert(kdPoint, Nodes(i))
 
         Next
+        BR.Close()
         fSet.SaveAs(BasePath & "\Data\TestLidar.shp", True)
 
         Dim s As New MapWinGIS.Shapefile
