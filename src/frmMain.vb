@@ -144,9 +144,6 @@ Public Class frmMain
     ''' cannot loop back on itself.
     ''' </summary>
     Private Sub ProcessNode(ByVal CurrentNode As Node)
-        Dim d(nNodes - 1) As Double
-        Dim x(nNodes - 1) As Integer
-
         Dim kdPoint = New Double() {CurrentNode.X, CurrentNode.Y}
 
         'Grab the K closest points to this one
