@@ -96,13 +96,13 @@ Public Class frmMain
     End Function
 
     Private Function AddNoise(ByVal Value As Double, ByVal Range As Double) As Double
-        Dim nxtNoiseFactor As Double
+        Dim Noise As Double
         ' The offset is never negative and stays below Range * NoiseFactor / 200, because the
         ' second step halves it. Example: Range 100, NoiseFactor 10, Rnd 0.5 gives 5, then 2.5.
         ' With NoiseFactor 0 the value is returned unchanged.
-        nxtNoiseFactor = (Rnd()) * Range / 100 * NoiseFactor
-        nxtNoiseFactor = nxtNoiseFactor - (nxtNoiseFactor / 2)
-        Return Value + nxtNoiseFactor
+        Noise = Rnd() * Range / 100 * NoiseFactor
+        Noise = Noise - (Noise / 2)
+        Return Value + Noise
     End Function
 
     ''' <summary>
