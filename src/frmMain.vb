@@ -21,7 +21,7 @@ Public Class frmMain
     Private Sub btnLoadDEM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoadDEM.Click
         Dim UT As New MapWinGIS.Utils
         Dim GCS As New MapWinGIS.GridColorScheme
-        Dim gI As New MapWinGIS.Image
+        Dim gI As MapWinGIS.Image
 
         g.Open(BasePath & "\Data\iron.bgd")
         GCS.UsePredefined(g.Minimum, g.Maximum, MapWinGIS.PredefinedColorScheme.SummerMountains)
