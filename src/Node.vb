@@ -1,5 +1,5 @@
 ''' <summary>
-''' A LiDAR point for the flow jobs: its position and elevation, and the lower neighbour it drains to.
+''' A LiDAR point for tracing flow: its position and elevation, and the lower neighbour it drains to.
 ''' </summary>
 Public Class Node
     Public X, Y, Z As Double

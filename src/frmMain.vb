@@ -193,7 +193,7 @@ Public Class frmMain
 
         Dim kdPoint = New Double() {ProjX, ProjY}
 
-        'Grab the K closest points to this one
+        'Grab the 10 closest points to this one
         Dim lVals() As Object = _tree.Nearest(kdPoint, 10)
 
         'Mark all the found points
