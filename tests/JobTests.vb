@@ -27,7 +27,7 @@ Public Class JobTests
                 Next
             Next
         End Using
-        WriteShapefile("outlets.shp", Enumerable.Range(0, 5).Select(Function(i) CType(New Point(105 + i * 40, 205), Geometry)))
+        WriteShapefile("outlets.shp", Enumerable.Range(0, 5).Select(Function(i) New Point(105 + i * 40, 205)))
         WriteShapefile("ironw.shp", {New Polygon(New LinearRing({New Coordinate(100, 200), New Coordinate(100, 300), New Coordinate(300, 300), New Coordinate(100, 200)}))})
         HydroLiDAR.My.Settings("BasePath") = Base
         Form = New frmMain()
